@@ -21,8 +21,8 @@ Module Program
         Application.EnableVisualStyles()
 
         ' The same folder is cleared again after all steps, whatever the outcome.
-        Base.Arquivos.ApagaPastaCompleto(Base.Arquivos.RetornaWindowsTemp(True, My.Application.AssemblyInfo.CompanyName))
-        Dim vWinTemp = Base.Arquivos.RetornaWindowsTemp(True, My.Application.AssemblyInfo.CompanyName)
+        Base.Arquivos.ApagaPastaCompleto(Base.Arquivos.RetornaWindowsTemp(True, My.Application.Info.CompanyName))
+        Dim vWinTemp = Base.Arquivos.RetornaWindowsTemp(True, My.Application.Info.CompanyName)
 
         vWinTemp = Base.Arquivos.RetornaWindowsTempArquivos
 
@@ -85,7 +85,7 @@ Module Program
         Base.Geral.DoEvents()
         Base.Geral.DoEvents()
 
-        Base.Arquivos.ApagaPastaCompleto(Base.Arquivos.RetornaWindowsTemp(True, My.Application.AssemblyInfo.CompanyName))
+        Base.Arquivos.ApagaPastaCompleto(Base.Arquivos.RetornaWindowsTemp(True, My.Application.Info.CompanyName))
 
         Dim vMsg As String = _
         "Possíveis causas:" & vbNewLine & vbNewLine & _

@@ -81,7 +81,7 @@ Class Componentes
                 End Select
 
                 If bAtualizar Then
-                    If Not Arquivos.CopiarArquivo(sArquivo, sArquivoAtual, False) Then Program.vEstadoProcesso = Program.EstadoFinal.ComErros
+                    If Not Arquivos.CopiarArquivo(sArquivo, sArquivoAtual, False) Then xAtualizar.vEstadoProcesso = xAtualizar.EstadoFinal.ComErros
                 End If
             Next
 
@@ -111,7 +111,7 @@ Class Componentes
             Geral.DoEvents()
         Catch ex As Exception
             Geral.ExibeErros(ex, "Erro no Registro do Componente '" & sArquivo & "'!")
-            Program.vEstadoProcesso = Program.EstadoFinal.ComErros
+            xAtualizar.vEstadoProcesso = xAtualizar.EstadoFinal.ComErros
         End Try
     End Sub
 
