@@ -16,6 +16,19 @@ Public Class PassosTests
     End Sub
 
     <Fact>
+    Public Sub RodaOInstaladorDoFrameworkEEsperaQueTermine()
+        ' A script in the place of dotNetFx40_Full_setup.exe, on a path with backslashes as
+        ' RetornaWindowsTempArquivos gives it, and -1 seconds as Main passes.
+        Dim sInstalador As String = Base.Arquivos.AdDirSep(Base.Arquivos.AdDirSep(PastaNova("instalador"))) & "dotNetFx40_Full_setup.exe"
+        File.WriteAllText(sInstalador, "#!/bin/sh" & vbLf & "sleep 1" & vbLf & "echo ""$@"" > ""$0.txt""" & vbLf)
+        Process.Start("chmod", "+x " & sInstalador.Replace("\", "/")).WaitForExit()
+
+        Base.Geral.ExecutarCmd_Ex(sInstalador & " /passive /promptrestart", -1, False)
+
+        Assert.Equal("/passive /promptrestart" & vbLf, File.ReadAllText(sInstalador & ".txt"))
+    End Sub
+
+    <Fact>
     Public Sub LocalizaOArquivoIdSoNasPastasPossiveis()
         Dim sProgramFiles As String = PastaNova("localizar")
         Environment.SetEnvironmentVariable("ProgramFiles", sProgramFiles)
