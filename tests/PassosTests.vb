@@ -4,6 +4,17 @@
 Public Class PassosTests
 
     <Fact>
+    Public Sub ApagaAPastaTemporariaComOConteudo()
+        Dim sPasta As String = PastaNova("limpar")
+        Directory.CreateDirectory(Path.Combine(sPasta, "sub"))
+        File.WriteAllText(Path.Combine(sPasta, "a.txt"), "")
+        File.WriteAllText(Path.Combine(sPasta, "sub", "b.txt"), "")
+
+        Assert.True(Base.Arquivos.ApagaPastaCompleto(Base.Arquivos.AdDirSep(sPasta)))
+        Assert.False(Directory.Exists(sPasta))
+    End Sub
+
+    <Fact>
     Public Sub ExtraiOPacoteEmbutidoComAsSubpastas()
         Dim sDestino As String = Base.Arquivos.RetornaWindowsTempArquivos
         Directory.Delete(sDestino, True)

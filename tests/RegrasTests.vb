@@ -1,4 +1,5 @@
 Imports System.Reflection
+Imports System.Reflection.Emit
 
 ''' <summary>
 ''' The rules the steps rest on: reading the manifest and the path helpers, on the examples their
@@ -48,8 +49,47 @@ Public Class RegrasTests
     <Fact>
     Public Sub RetornaExtensaoArquivoTomaOUltimoPonto()
         Assert.Equal("txt", Base.Arquivos.RetornaExtensaoArquivo("c:\teste.txt"))
-        Assert.Equal("2\leia", Base.Arquivos.RetornaExtensaoArquivo("C:\v1.2\leia"))
+        Assert.Equal("", Base.Arquivos.RetornaExtensaoArquivo("C:\v1.2\leia"))
         Assert.Equal("", Base.Arquivos.RetornaExtensaoArquivo("nome."))
+    End Sub
+
+    <Fact>
+    Public Sub GravarArquivoAcrescentaAoArquivoExistente()
+        Dim sArquivo As String = Path.Combine(PastaNova("gravar"), "a.txt")
+        File.WriteAllText(sArquivo, "12")
+        Assert.True(Base.Arquivos.GravarArquivo(sArquivo, {Asc("a"), Asc("b")}, False, True))
+        Assert.Equal("12ab", File.ReadAllText(sArquivo))
+    End Sub
+
+    <Fact>
+    Public Sub LocalizarArquivosAceitaUmaListaDePadroes()
+        Dim sPasta As String = PastaNova("padroes")
+        For Each sNome As String In {"a.ver", "b.dll", "c.txt"}
+            File.WriteAllText(Path.Combine(sPasta, sNome), "")
+        Next
+        Assert.Equal({"a.ver", "b.dll"}, Base.Arquivos.LocalizarArquivos(sPasta, "*.ver, b.dll").Select(Function(s) Path.GetFileName(s)).OrderByDescending(Function(s) Path.GetExtension(s)))
+    End Sub
+
+    ''' <summary>
+    ''' Builds a library whose file version is sVersao, the only thing FileVersionInfo reads from it.
+    ''' </summary>
+    Private Shared Function VersaoDe(sVersao As String) As FileVersionInfo
+        Dim sPasta As String = PastaNova("versao" & sVersao)
+        Dim oNome As New AssemblyName("v" & sVersao.Replace(".", "_"))
+        Dim oAssembly As AssemblyBuilder = AppDomain.CurrentDomain.DefineDynamicAssembly(oNome, AssemblyBuilderAccess.Save, sPasta)
+        oAssembly.SetCustomAttribute(New CustomAttributeBuilder(GetType(AssemblyFileVersionAttribute).GetConstructor({GetType(String)}), {sVersao}))
+        oAssembly.DefineVersionInfoResource()
+        oAssembly.DefineDynamicModule(oNome.Name, oNome.Name & ".dll")
+        oAssembly.Save(oNome.Name & ".dll")
+        Return FileVersionInfo.GetVersionInfo(Path.Combine(sPasta, oNome.Name & ".dll"))
+    End Function
+
+    <Fact>
+    Public Sub ComparaVersoesInstalarLeMaiorMenorBuildEPrivadaComoNumeros()
+        Dim compara As MethodInfo = GetType(Base.Componentes).GetMethod("ComparaVersoesInstalar", BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim v10 As FileVersionInfo = VersaoDe("1.0.10.0"), v9 As FileVersionInfo = VersaoDe("1.0.9.5")
+        Assert.True(compara.Invoke(Nothing, {v10, Date.MinValue, v9, Date.MaxValue}))
+        Assert.False(compara.Invoke(Nothing, {v9, Date.MaxValue, v10, Date.MinValue}))
     End Sub
 
     <Fact>

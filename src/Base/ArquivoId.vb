@@ -205,7 +205,9 @@ Class ArquivoId
                 Dim PastaOrigem As String = RetornaNomePasta(s, True)
 
                 'Copiar o Arquivo Id para a Pasta
-                If CopiarArquivo(sPastaTempInstalar & m.ArquivoId, s, False) Then
+                ' The package copy of the file found, by its own name, since ArquivoId may be a
+                ' pattern or a list.
+                If CopiarArquivo(sPastaTempInstalar & RetornaNomeArquivo(s, True), s, False) Then
 
                     For Each z As String In lstCopiarComVersion
 

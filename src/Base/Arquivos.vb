@@ -360,6 +360,8 @@ Class Arquivos
                 Next
             End If
             aryAux = Nothing
+            ' The folder itself goes last, now that its contents are gone.
+            Base.Arquivos.ApagarPasta(sPasta, FileIO.UIOption.OnlyErrorDialogs, False, True, True)
             ' True only when sPasta itself no longer exists, whatever was deleted inside it.
             If Base.Arquivos.DirExiste(sPasta) Then Return False
             Return True
@@ -419,10 +421,9 @@ Class Arquivos
                     End If
                 End If
                 ' Faz assim porque não tem certeza se o WriteAllBytes sobrescreve ou não... se sobrescreve tem que apagar antes
-                If Not Base.Arquivos.ApagarArquivo(NomeArquivo, FileIO.UIOption.OnlyErrorDialogs) Then Return False
+                ' With AdicionarNoFinal the existing file is kept, so the bytes go after its contents.
+                If Not AdicionarNoFinal AndAlso Not Base.Arquivos.ApagarArquivo(NomeArquivo, FileIO.UIOption.OnlyErrorDialogs) Then Return False
             End If
-            ' An existing file was always removed above, so AdicionarNoFinal only ever appends to
-            ' a file that this call has just started.
             My.Computer.FileSystem.WriteAllBytes(NomeArquivo, ConteudoArquivo, AdicionarNoFinal)
             Return Base.Arquivos.ArquivoExiste(NomeArquivo)
         Catch ex As Exception
@@ -487,9 +488,10 @@ Class Arquivos
     Public Shared Function LocalizarArquivos(Pasta As String, ArquivoCoringas As String, Optional ConteudoABuscar As String = "") As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
         Try
             ' An empty ConteudoABuscar matches every file. The search always goes into subfolders,
-            ' and the True argument makes content matching case-insensitive.
+            ' and the True argument makes content matching case-insensitive. ArquivoCoringas may
+            ' hold several patterns separated by commas, as the manifest's ArquivoId does.
             Return My.Computer.FileSystem.FindInFiles(Pasta, ConteudoABuscar, True, FileIO.SearchOption.SearchAllSubDirectories,
-                                        New String() {ArquivoCoringas})
+                                        Array.ConvertAll(Split(ArquivoCoringas, ","), AddressOf Trim))
         Catch ex As Exception
             ExibeErros(ex)
             Return Nothing
@@ -503,7 +505,7 @@ Class Arquivos
     ' ###################################################################################################################################################
     Public Shared Function DriveInfo(Drive As Char) As System.IO.DriveInfo
         Try
-            If Base.Arquivos.DirExiste(Drive) Then Return My.Computer.FileSystem.GetDriveInfo(Drive)
+            If Base.Arquivos.DirExiste(Drive & ":\") Then Return My.Computer.FileSystem.GetDriveInfo(Drive)
             Return Nothing
         Catch ex As Exception
             ExibeErros(ex)
@@ -656,10 +658,10 @@ Class Arquivos
         Dim PosAux As Integer
         Try
 
-            ' The last dot anywhere in the string is used, including dots in folder names:
-            ' "C:\v1.2\leia" gives "2\leia". "nome." gives "".
+            ' The last dot after the last separator is used, so a dot in a folder name gives no
+            ' extension: "C:\v1.2\leia" gives "". "nome." gives "".
             PosAux = InStrRev(sArquivo, ".")
-            If PosAux <= 0 Then
+            If PosAux <= 0 OrElse PosAux < InStrRev(sArquivo, "\") OrElse PosAux < InStrRev(sArquivo, "/") Then
                 Return ""
             End If
             Return Right(sArquivo, Len(sArquivo) - PosAux)

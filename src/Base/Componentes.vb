@@ -145,13 +145,13 @@ Class Componentes
             Return False
         ElseIf versaoAtual.FileMinorPart < versaoNova.FileMinorPart Then
             Return True
+        ElseIf versaoAtual.FileBuildPart > versaoNova.FileBuildPart Then
+            Return False
+        ElseIf versaoAtual.FileBuildPart < versaoNova.FileBuildPart Then
+            Return True
         ElseIf versaoAtual.FilePrivatePart > versaoNova.FilePrivatePart Then
             Return False
         ElseIf versaoAtual.FilePrivatePart < versaoNova.FilePrivatePart Then
-            Return True
-        ElseIf versaoAtual.FileVersion > versaoNova.FileVersion Then
-            Return False
-        ElseIf versaoAtual.FileVersion < versaoNova.FileVersion Then
             Return True
         Else
             Return False

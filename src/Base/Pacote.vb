@@ -33,14 +33,14 @@ Public Class Pacote
     Private Shared Function DecompressFile(ByVal sDir As String, zipStream As GZipStream, progress As ProgressDelegate) As Boolean
         'Decompress file name
         Dim bytes As Byte() = New Byte(3) {}
-        Dim size As Int32 = zipStream.Read(bytes, 0, 4)
+        Dim size As Int32 = LerCompleto(zipStream, bytes)
         If size < 4 Then Return False
         Dim fileNameLength As Integer = BitConverter.ToInt32(bytes, 0)
 
         bytes = New Byte(1) {}
         Dim sb As New StringBuilder
         For i As Integer = 0 To fileNameLength - 1
-            zipStream.Read(bytes, 0, 2)
+            LerCompleto(zipStream, bytes)
             Dim c As Char = BitConverter.ToChar(bytes, 0)
             sb.Append(c)
         Next
@@ -50,7 +50,7 @@ Public Class Pacote
 
         'Decompress file content
         bytes = New Byte(3) {}
-        zipStream.Read(bytes, 0, 4)
+        LerCompleto(zipStream, bytes)
         Dim iFileLen As Integer = BitConverter.ToInt32(bytes, 0)
 
         bytes = New Byte(iFileLen - 1) {}
@@ -73,6 +73,20 @@ Public Class Pacote
         End Using
 
         Return True
+    End Function
+
+    ''' <summary>
+    ''' Fills the buffer, reading again while the stream returns fewer bytes than asked, and
+    ''' returns the count read, which is less only at the end of the stream.
+    ''' </summary>
+    Private Shared Function LerCompleto(zipStream As GZipStream, bytes As Byte()) As Integer
+        Dim iLidos As Integer = 0
+        While iLidos < bytes.Length
+            Dim iParte As Integer = zipStream.Read(bytes, iLidos, bytes.Length - iLidos)
+            If iParte <= 0 Then Exit While
+            iLidos += iParte
+        End While
+        Return iLidos
     End Function
 
     Private Shared Sub CompressDirectory(sInDir As String, sOutFile As String, progress As ProgressDelegate)
@@ -140,11 +154,14 @@ Public Class Pacote
 
             If ForceLatin1 AndAlso Encoding Is Nothing Then Encoding = System.Text.Encoding.GetEncoding("iso-8859-1")
 
-            If Encoding Is Nothing Then
-                Return New StreamReader(Stream, True).ReadToEnd
-            Else
-                Return New StreamReader(Stream, Encoding, True).ReadToEnd
-            End If
+            ' Closing the resource stream at the end also releases the reader on it.
+            Using Stream
+                If Encoding Is Nothing Then
+                    Return New StreamReader(Stream, True).ReadToEnd
+                Else
+                    Return New StreamReader(Stream, Encoding, True).ReadToEnd
+                End If
+            End Using
 
         Catch ex As Exception
             Return ""
