@@ -54,14 +54,7 @@ Public Class Pacote
         Dim iFileLen As Integer = BitConverter.ToInt32(bytes, 0)
 
         bytes = New Byte(iFileLen - 1) {}
-        Dim iLidos As Integer = 0
-        ' Read may return fewer bytes than asked, so this loops until the buffer is full or the
-        ' stream ends.
-        While iLidos < bytes.Length
-            Dim iParte As Integer = zipStream.Read(bytes, iLidos, bytes.Length - iLidos)
-            If iParte <= 0 Then Exit While
-            iLidos += iParte
-        End While
+        LerCompleto(zipStream, bytes)
 
         Dim sFileName As String = Path.Combine(sDir, sFileNameRelative)
         Dim sFileDir As String = Path.GetDirectoryName(sFileName)
