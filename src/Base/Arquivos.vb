@@ -1,6 +1,4 @@
 Imports System.IO
-Imports SelroNor.Globais
-Imports SelroNor.Controles
 Namespace Base
 Class Arquivos
 
