@@ -195,8 +195,6 @@ Class ArquivoId
                 End If
             Next
 
-            Dim m As New Manifesto
-
             For Each s As String In listaArquivoId
                 frmIntro.lstInfo.Items.Add("Atualizando [" & s & "]")
                 frmIntro.lstInfo.SelectedIndex = frmIntro.lstInfo.Items.Count - 1 'Rolar para o Final.
@@ -233,7 +231,6 @@ Class ArquivoId
                 frmIntro.lstInfo.SelectedIndex = frmIntro.lstInfo.Items.Count - 1 'Rolar para o Final.
             Next
 
-            m = Nothing
             DoEvents()
 
             'Já foi atualizado Coisas Essenciais: Não é mais importante Simbolizar Sucesso:

@@ -41,8 +41,7 @@ Public Class Pacote
         Dim sb As New StringBuilder
         For i As Integer = 0 To fileNameLength - 1
             LerCompleto(zipStream, bytes)
-            Dim c As Char = BitConverter.ToChar(bytes, 0)
-            sb.Append(c)
+            sb.Append(BitConverter.ToChar(bytes, 0))
         Next
 
         Dim sFileNameRelative As String = sb.ToString
@@ -125,9 +124,8 @@ Public Class Pacote
             'verifica as condições do stream
             If s Is Nothing Then Return Nothing
 
-            Dim b As New BinaryReader(s)
-            'pronto! retorne a matriz de bytes Existente no stream 'b'
-            Return b.BaseStream
+            'pronto! retorne o stream 's'
+            Return s
 
         Catch ex As Exception
             If bExibirErros Then ExibeErros(ex, "")
