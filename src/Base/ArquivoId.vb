@@ -207,22 +207,22 @@ Class ArquivoId
                 ' pattern or a list.
                 If CopiarArquivo(sPastaTempInstalar & RetornaNomeArquivo(s, True), s, False) Then
 
-                    For Each z As String In lstCopiarComVersion
+                    For Each ArquivoPacote As String In lstCopiarComVersion
 
-                        Dim v2 As String = RetornaNomeArquivo(z, True)
+                        Dim NomeArquivo As String = RetornaNomeArquivo(ArquivoPacote, True)
                         ' Strips the temp prefix, ignoring case, to get the subfolder relative to
                         ' the package root. If temp is "C:\T\" and the folder comes back as
                         ' "C:\T\bin\", this gives "bin\", so the target is PastaOrigem & "bin\" &
                         ' "a.dll". The plain concatenation needs both folder strings to end with a
                         ' separator.
-                        Dim PastaDestino As String = Replace(RetornaNomePasta(z, True), sPastaTempInstalar, "", 1, -1, CompareMethod.Text)
+                        Dim PastaDestino As String = Replace(RetornaNomePasta(ArquivoPacote, True), sPastaTempInstalar, "", 1, -1, CompareMethod.Text)
 
-                        frmIntro.lstInfo.Items.Add("... [" & PastaDestino & v2 & "]")
+                        frmIntro.lstInfo.Items.Add("... [" & PastaDestino & NomeArquivo & "]")
                         frmIntro.lstInfo.SelectedIndex = frmIntro.lstInfo.Items.Count - 1 'Rolar para o Final.
 
                         ' The result of this copy is not checked, and the loop goes on with the
                         ' next file.
-                        CopiarArquivo(z, PastaOrigem & PastaDestino & v2, False)
+                        CopiarArquivo(ArquivoPacote, PastaOrigem & PastaDestino & NomeArquivo, False)
 
                     Next
                 End If

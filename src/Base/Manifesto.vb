@@ -79,10 +79,10 @@ Class Manifesto
         'As Versões Possíveis dos Nomes são pesquisados antes de carregarmos a PastaBase Aqui.
 
 
-        Dim LPv As String = LerTagXml("pastaspossiveis", sInstalarXml)
+        Dim ListaPastas As String = LerTagXml("pastaspossiveis", sInstalarXml)
         ' An empty tag still yields one empty entry. Blank entries stay "" and get no PastaBase
         ' prefix.
-        Dim Nomes() As String = Split(LPv, ",")
+        Dim Nomes() As String = Split(ListaPastas, ",")
 
         For i As Integer = 0 To UBound(Nomes)
             Nomes(i) = Trim(Nomes(i))
