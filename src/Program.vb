@@ -99,7 +99,7 @@ Module Program
             Case EstadoFinal.Cancelado
                 Base.Geral.ExibeErros("Atualização Cancelada devido a Erros!" & vbNewLine & vbNewLine & vMsg)
             Case Else
-                Base.Geral.MsgBoxInfo("Atualização Completada!", CStr(64))
+                Base.Geral.MsgBoxInfo("Atualização Completada!", CStr(MsgBoxStyle.Information))
         End Select
 
 

@@ -163,7 +163,7 @@ Module xAtualizar
         Base.Geral.ExibeErros("Atualização Cancelada devido a Erros!" & vbNewLine & vbNewLine & vTxt)
 
       Case Else
-        Base.Geral.MsgBoxInfo("Atualização Completada!", CStr(64))
+        Base.Geral.MsgBoxInfo("Atualização Completada!", CStr(MsgBoxStyle.Information))
 
     End Select
 
